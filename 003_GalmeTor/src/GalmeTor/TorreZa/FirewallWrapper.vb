@@ -1,0 +1,16 @@
+Imports NetFwTypeLib
+Namespace GalmeTor.TorreZa
+Public Class FirewallWrapper
+
+    Private Const CLSID_FIREWALL_MANAGER As String = "{304CE942-6E39-40D8-943A-B913C40C9CD4}"
+
+    Public Shared Function GetFirewallManager() As NetFwTypeLib.INetFwMgr
+        Dim objectGuid As Guid = New Guid(CLSID_FIREWALL_MANAGER)
+        Dim progamType = Type.GetTypeFromCLSID(objectGuid)
+        Dim firewallManager As NetFwTypeLib.INetFwMgr = TryCast(Activator.CreateInstance(progamType), _
+        NetFwTypeLib.INetFwMgr)
+
+        Return firewallManager
+    End Function
+End Class
+End Namespace
