@@ -58,11 +58,10 @@ Public Class Program
             End If
         Loop
 
+        GlobalSingleton.Instance().PathDownloads = GetPathConBarraFinale(GlobalSingleton.Instance().PathGbExe) & "Prog\GB_SqlSetup\FilesInstallazione\"
         If Not (My.Computer.FileSystem.DirectoryExists(GlobalSingleton.Instance().PathDownloads)) Then
             My.Computer.FileSystem.CreateDirectory(GlobalSingleton.Instance().PathDownloads)
         End If
-
-        GlobalSingleton.Instance().PathDownloads = GetPathConBarraFinale(GlobalSingleton.Instance().PathGbExe) & "Prog\GB_SqlSetup\FilesInstallazione\"
         GlobalSingleton.Instance().StepInstallazione = Costanti.EnumStepInstallazione.TIPO_INSTALLAZIONE
         GestioneAutoRunRegistro()
 
