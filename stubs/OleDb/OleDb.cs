@@ -8,8 +8,34 @@ using System.Data.Common;
 using System.Linq;
 using Mono.Data.Sqlite;
 
+namespace System.Runtime.CompilerServices
+{
+    [AttributeUsage(AttributeTargets.Method)]
+    internal sealed class ModuleInitializerAttribute : Attribute { }
+}
+
 namespace System.Data.OleDb
 {
+    internal static class OleDbRegistration
+    {
+        // Mono's DbProviderFactories always answers "System.Data.OleDb" with the framework's
+        // factory, ahead of any <DbProviderFactories> entry of the program's .config; when the
+        // assembly that holds this stand-in is loaded, its row of the provider table is pointed at
+        // the stand-in's factory.
+        [System.Runtime.CompilerServices.ModuleInitializer]
+        internal static void Register()
+        {
+            DbProviderFactories.GetFactoryClasses();
+            var table = (DataTable)typeof(DbProviderFactories).GetField("_providerTable", Reflection.BindingFlags.Static | Reflection.BindingFlags.NonPublic)?.GetValue(null);
+            DataRow row = table?.Rows.Find("System.Data.OleDb");
+            if (row == null) return;
+            DataColumn column = row.Table.Columns["AssemblyQualifiedName"];
+            column.ReadOnly = false;
+            row[column] = typeof(OleDbFactory).AssemblyQualifiedName;
+            column.ReadOnly = true;
+        }
+    }
+
     public sealed class OleDbFactory : DbProviderFactory
     {
         public static readonly OleDbFactory Instance = new OleDbFactory();
