@@ -1,38 +1,75 @@
 #!/usr/bin/env bash
 # Starts the setup program as on a customer's disk: a GB folder ($RUN_DIR/GB) with the program in
 # GB/Prog/GB_SqlSetup, under Mono with MONO_IOMAP=all, a registry of its own ($RUN_DIR/registry)
-# and a home of its own. The folder is kept between starts (the second start of S1 reads the Run
-# value that the first one wrote).
-#   --fresh   lay the folder out anew
-#   --no-gb   no Gb.exe above the program: the GB path comes from
-#             HKLM\SOFTWARE\GalmeTor S.p.A.\PathInstallazione (set to $RUN_DIR/GB)
+# and a home of its own, its working folder $RUN_DIR holding the drive C: (and c:, a link to it).
+# With it run the stand-ins of stubs/: the web server (setup server and web service, reached as
+# the HTTP proxy), the Windows programs (on PATH, recording into $RUN_DIR/windows-programs.log)
+# and the firewall manager (HNetCfg.dll beside the program).
+# The folder is kept between starts (the second start of S1 reads the Run value that the first one
+# wrote).
+#   --fresh              lay the folder out anew
+#   --no-gb              no Gb.exe above the program: the GB path comes from
+#                        HKLM\SOFTWARE\GalmeTor S.p.A.\PathInstallazione (set to $RUN_DIR/GB)
+#   --missing NAME       the setup server lacks the file NAME
+#   --firewall-off       the firewall stand-in reports the firewall off
+#   --packages-present   Access engine and Native Client in the registry, SQL 2005 BC marker file
 set -euo pipefail
 root="$(cd "$(dirname "$0")/.." && pwd)"
 RUN_DIR="${RUN_DIR:-/tmp/galmetor-run}"
-fresh=0; gb=1
-for arg in "$@"; do
-    case "$arg" in
+PORT="${SETUP_SERVER_PORT:-18080}"
+fresh=0; gb=1; missing=""; packages=0
+export HNETCFG_FIREWALL_ENABLED=true
+while [ $# -gt 0 ]; do
+    case "$1" in
         --fresh) fresh=1 ;;
         --no-gb) gb=0 ;;
+        --missing) missing="$2"; shift ;;
+        --firewall-off) HNETCFG_FIREWALL_ENABLED=false ;;
+        --packages-present) packages=1 ;;
     esac
+    shift
 done
 
-dotnet build -v q -nologo "$root/003_GalmeTor/src/App.vbproj" >/dev/null
+dotnet build -v q -nologo "$root/stubs/HNetCfg/HNetCfg.vbproj" >/dev/null
 [ $fresh = 1 ] && rm -rf "$RUN_DIR"
 prog="$RUN_DIR/GB/Prog/GB_SqlSetup"
-mkdir -p "$prog" "$RUN_DIR/home"
-cp -r "$root/003_GalmeTor/src/bin/Debug/net48/." "$prog/"
+mkdir -p "$prog" "$RUN_DIR/home" "$RUN_DIR/C:/Gb/Servizio"
+[ -e "$RUN_DIR/c:" ] || ln -s "C:" "$RUN_DIR/c:"
+cp -r "$root/003_GalmeTor/src/bin/Debug/net48/." "$root/stubs/HNetCfg/bin/Debug/net48/HNetCfg.dll" "$prog/"
 if [ $gb = 1 ]; then touch "$RUN_DIR/GB/Gb.exe"; else rm -f "$RUN_DIR/GB/Gb.exe"; fi
+# Mono maps the backslashes of a Windows path for some calls (FileStream) and not for others
+# (File.Exists, a working directory): the disk gives those paths both names, as Windows would.
+(cd "$RUN_DIR" && mkdir -p GB/Prog/GB_SqlSetup/FilesInstallazione && ln -sfn GB/Prog/GB_SqlSetup/FilesInstallazione 'GB\Prog\GB_SqlSetup\FilesInstallazione\' \
+    && ln -sfn C:/Gb/Servizio 'c:\Gb\Servizio\' \
+    && for f in AccessDatabaseEngine.exe sqlncli.msi SQLServer2005_BC.msi; do ln -sf "C:/Gb/Servizio/$f" "C:\Gb\Servizio\$f"; done \
+    && for f in sqlncli_Installed.gb SQLServer2005_BC_Installed.gb; do ln -sf "C:/Gb/Servizio/$f" "c:\Gb\Servizio\$f"; done)
 
-# The Run key exists on Windows; the GB install path is in the registry when GB was installed.
+# The registry: the Run key exists on Windows; the GB install path is there when GB was installed.
 machine="$RUN_DIR/registry/LocalMachine/software"
 mkdir -p "$machine/microsoft/windows/currentversion/run"
-if [ $gb = 0 ]; then
-    mkdir -p "$machine/galmetor s.p.a./pathinstallazione"
-    printf '<values><value name="Path" type="string">%s</value></values>\n' "$RUN_DIR/GB" \
-        > "$machine/galmetor s.p.a./pathinstallazione/values.xml"
+value() { mkdir -p "$1"; printf '<values><value name="%s" type="string">%s</value></values>\n' "$2" "$3" > "$1/values.xml"; }
+[ $gb = 1 ] || value "$machine/galmetor s.p.a./pathinstallazione" Path "$RUN_DIR/GB"
+if [ $packages = 1 ]; then
+    value "$RUN_DIR/registry/ClassesRoot/microsoft.ace.oledb.12.0" "" "Microsoft Office 12.0 Access Database Engine OLE DB Provider"
+    value "$machine/odbc/odbcinst.ini/odbc drivers" "SQL Server Native Client 10.0" Installed
+    mkdir -p "$RUN_DIR/C:/Gb/Servizio"; touch "$RUN_DIR/C:/Gb/Servizio/SQLServer2005_BC_Installed.gb"
 fi
 
+# The files of the setup server: stand-ins with the names that DownloadFiles asks for.
+served="$RUN_DIR/server"
+rm -rf "$served"; mkdir -p "$served/setup" "$served/Servizio/InstallazioneSQLServer2008"
+for file in setup/GB.exe.zip setup/app.zip setup/lib.zip Servizio/DatabaseBrowserPortable.paf.exe \
+    Servizio/InstallazioneSQLServer2008/SQLEXPR_x86_ENU.exe Servizio/InstallazioneSQLServer2008/SQLManagementStudio_x86_ENU.exe \
+    Servizio/InstallazioneSQLServer2008/InstallazioneSSMS.bat Servizio/AccessDatabaseEngine.exe \
+    Servizio/sqlncli_x64.msi Servizio/sqlncli_x86.msi Servizio/SQLServer2005_BC_x64.msi Servizio/SQLServer2005_BC_x86.msi; do
+    [ "$(basename "$file")" = "$missing" ] || echo "stand-in of $(basename "$file")" > "$served/$file"
+done
+python3 "$root/stubs/web-server/server.py" --port "$PORT" --root "$served" --db "$RUN_DIR/webservice.db" > "$RUN_DIR/web-server.log" 2>&1 &
+server=$!
+trap 'kill $server 2>/dev/null' EXIT
+
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$RUN_DIR/registry" HOME="$RUN_DIR/home"
+export http_proxy="http://127.0.0.1:$PORT" PATH="$root/stubs/windows-programs:$PATH"
+export WINDOWS_PROGRAMS_LOG="$RUN_DIR/windows-programs.log"
 cd "$RUN_DIR"
-exec mono "$prog/GalmeTor.TorreZa.exe"
+mono "$prog/GalmeTor.TorreZa.exe"

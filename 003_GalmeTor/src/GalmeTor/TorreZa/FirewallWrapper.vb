@@ -5,9 +5,7 @@ Public Class FirewallWrapper
     Private Const CLSID_FIREWALL_MANAGER As String = "{304CE942-6E39-40D8-943A-B913C40C9CD4}"
 
     Public Shared Function GetFirewallManager() As NetFwTypeLib.INetFwMgr
-        Dim objectGuid As Guid = New Guid(CLSID_FIREWALL_MANAGER)
-        Dim progamType = Type.GetTypeFromCLSID(objectGuid)
-        Dim firewallManager As NetFwTypeLib.INetFwMgr = TryCast(Activator.CreateInstance(progamType), _
+        Dim firewallManager As NetFwTypeLib.INetFwMgr = TryCast(CreateObject("HNetCfg.FwMgr"), _
         NetFwTypeLib.INetFwMgr)
 
         Return firewallManager

@@ -490,6 +490,10 @@ Public Class frmSqlSetup
         Dim messaggio As New System.Text.StringBuilder
         Try
             LogService.INSTANCE.Info(GetCurrentMethod() + " --> INIZIO")
+            If My.Computer.FileSystem.FileExists(GlobalSingleton.Instance.PathDownloads + "SqlInstall.log") Then
+                G_doInstall.LogSetupAggiornato()
+                Exit Sub
+            End If
 
             GlobalSingleton.Instance.EsitiStep.Clear()
             GlobalSingleton.Instance.PasswordUtente = ""
