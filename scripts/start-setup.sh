@@ -4,7 +4,8 @@
 # and a home of its own, its working folder $RUN_DIR holding the drive C: (and c:, a link to it).
 # With it run the stand-ins of stubs/: the web server (setup server and web service, reached as
 # the HTTP proxy), the Windows programs (on PATH, recording into $RUN_DIR/windows-programs.log)
-# and the firewall manager (HNetCfg.dll beside the program).
+# the firewall manager (HNetCfg.dll beside the program) and SQL Server (instance GB_MSSQL_EXPRESS,
+# its data in $RUN_DIR/sql-server).
 # The folder is kept between starts (the second start of S1 reads the Run value that the first one
 # wrote).
 #   --fresh              lay the folder out anew
@@ -13,11 +14,12 @@
 #   --missing NAME       the setup server lacks the file NAME
 #   --firewall-off       the firewall stand-in reports the firewall off
 #   --packages-present   Access engine and Native Client in the registry, SQL 2005 BC marker file
+#   --no-sql-server      the SQL Server stand-in is not started
 set -euo pipefail
 root="$(cd "$(dirname "$0")/.." && pwd)"
 RUN_DIR="${RUN_DIR:-/tmp/galmetor-run}"
 PORT="${SETUP_SERVER_PORT:-18080}"
-fresh=0; gb=1; missing=""; packages=0
+fresh=0; gb=1; missing=""; packages=0; sql=1
 export HNETCFG_FIREWALL_ENABLED=true
 while [ $# -gt 0 ]; do
     case "$1" in
@@ -26,6 +28,7 @@ while [ $# -gt 0 ]; do
         --missing) missing="$2"; shift ;;
         --firewall-off) HNETCFG_FIREWALL_ENABLED=false ;;
         --packages-present) packages=1 ;;
+        --no-sql-server) sql=0 ;;
     esac
     shift
 done
@@ -33,16 +36,15 @@ done
 dotnet build -v q -nologo "$root/stubs/HNetCfg/HNetCfg.vbproj" >/dev/null
 [ $fresh = 1 ] && rm -rf "$RUN_DIR"
 prog="$RUN_DIR/GB/Prog/GB_SqlSetup"
-mkdir -p "$prog" "$RUN_DIR/home" "$RUN_DIR/C:/Gb/Servizio"
+mkdir -p "$prog/FilesInstallazione" "$RUN_DIR/home" "$RUN_DIR/C:/Gb/Servizio"
 [ -e "$RUN_DIR/c:" ] || ln -s "C:" "$RUN_DIR/c:"
 cp -r "$root/003_GalmeTor/src/bin/Debug/net48/." "$root/stubs/HNetCfg/bin/Debug/net48/HNetCfg.dll" "$prog/"
 if [ $gb = 1 ]; then touch "$RUN_DIR/GB/Gb.exe"; else rm -f "$RUN_DIR/GB/Gb.exe"; fi
-# Mono maps the backslashes of a Windows path for some calls (FileStream) and not for others
-# (File.Exists, a working directory): the disk gives those paths both names, as Windows would.
-(cd "$RUN_DIR" && mkdir -p GB/Prog/GB_SqlSetup/FilesInstallazione && ln -sfn GB/Prog/GB_SqlSetup/FilesInstallazione 'GB\Prog\GB_SqlSetup\FilesInstallazione\' \
-    && ln -sfn C:/Gb/Servizio 'c:\Gb\Servizio\' \
-    && for f in AccessDatabaseEngine.exe sqlncli.msi SQLServer2005_BC.msi; do ln -sf "C:/Gb/Servizio/$f" "C:\Gb\Servizio\$f"; done \
-    && for f in sqlncli_Installed.gb SQLServer2005_BC_Installed.gb; do ln -sf "C:/Gb/Servizio/$f" "c:\Gb\Servizio\$f"; done)
+# Mono maps the backslashes of a Windows path for some calls and not for others: File.Exists keeps
+# c:\Gb\Servizio\ as one name, a working directory keeps its trailing backslash. The disk gives
+# those folders both names, as Windows would.
+ln -sfn FilesInstallazione "$prog/"'FilesInstallazione\'
+ln -sfn C:/Gb/Servizio "$RUN_DIR/"'c:\Gb\Servizio\'
 
 # The registry: the Run key exists on Windows; the GB install path is there when GB was installed.
 machine="$RUN_DIR/registry/LocalMachine/software"
@@ -52,7 +54,8 @@ value() { mkdir -p "$1"; printf '<values><value name="%s" type="string">%s</valu
 if [ $packages = 1 ]; then
     value "$RUN_DIR/registry/ClassesRoot/microsoft.ace.oledb.12.0" "" "Microsoft Office 12.0 Access Database Engine OLE DB Provider"
     value "$machine/odbc/odbcinst.ini/odbc drivers" "SQL Server Native Client 10.0" Installed
-    mkdir -p "$RUN_DIR/C:/Gb/Servizio"; touch "$RUN_DIR/C:/Gb/Servizio/SQLServer2005_BC_Installed.gb"
+    touch "$RUN_DIR/C:/Gb/Servizio/SQLServer2005_BC_Installed.gb"
+    ln -sf C:/Gb/Servizio/SQLServer2005_BC_Installed.gb "$RUN_DIR/"'c:\Gb\Servizio\SQLServer2005_BC_Installed.gb'
 fi
 
 # The files of the setup server: stand-ins with the names that DownloadFiles asks for.
@@ -65,8 +68,14 @@ for file in setup/GB.exe.zip setup/app.zip setup/lib.zip Servizio/DatabaseBrowse
     [ "$(basename "$file")" = "$missing" ] || echo "stand-in of $(basename "$file")" > "$served/$file"
 done
 python3 "$root/stubs/web-server/server.py" --port "$PORT" --root "$served" --db "$RUN_DIR/webservice.db" > "$RUN_DIR/web-server.log" 2>&1 &
-server=$!
-trap 'kill $server 2>/dev/null' EXIT
+servers=$!
+if [ $sql = 1 ]; then
+    # The sa password is the one the setup program installs with and connects with.
+    python3 "$root/stubs/sql-server/server.py" --port "${SQL_SERVER_PORT:-14330}" --sa-password '<SA_PASSWORD>' \
+        --data "$RUN_DIR/sql-server" --schema "$root/002_GalmeTorCore/src/Schema" > "$RUN_DIR/sql-server.log" 2>&1 &
+    servers="$servers $!"
+fi
+trap 'kill $servers 2>/dev/null' EXIT
 
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$RUN_DIR/registry" HOME="$RUN_DIR/home"
 export http_proxy="http://127.0.0.1:$PORT" PATH="$root/stubs/windows-programs:$PATH"
