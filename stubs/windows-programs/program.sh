@@ -9,9 +9,9 @@ echo "$name $*" >> "${WINDOWS_PROGRAMS_LOG:-/tmp/windows-programs.log}"
 case "$name" in
     SQLEXPR_x86_ENU.exe)
         # A finished install leaves the instance: its Setup values in the registry (the one of
-        # MONO_REGISTRY_PATH) and its sqlservr.exe.
+        # MONO_REGISTRY_PATH) and its sqlservr.exe (in $PROGRAM_FILES, else beside that registry).
         case " $* " in *" /ACTION=Install "*" /INSTANCENAME=GB_MSSQL_EXPRESS "*) ;; *) exit 0 ;; esac
-        root="$(dirname "${MONO_REGISTRY_PATH:?}")/Microsoft SQL Server/MSSQL10_50.GB_MSSQL_EXPRESS/MSSQL"
+        root="${PROGRAM_FILES:-$(dirname "${MONO_REGISTRY_PATH:?}")}/Microsoft SQL Server/MSSQL10_50.GB_MSSQL_EXPRESS/MSSQL"
         mkdir -p "$root/Binn" "$root/DATA"
         touch "$root/Binn/sqlservr.exe"
         key="$MONO_REGISTRY_PATH/LocalMachine/software/microsoft/microsoft sql server/mssql10_50.gb_mssql_express/setup"
