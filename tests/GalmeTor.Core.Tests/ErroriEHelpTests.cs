@@ -51,7 +51,7 @@ namespace GalmeTor.Core.Tests
 
     public class SegnalazioneTests
     {
-        private static int PortaLibera()
+        internal static int PortaLibera()
         {
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
