@@ -15,11 +15,12 @@
 #   --firewall-off       the firewall stand-in reports the firewall off
 #   --packages-present   Access engine and Native Client in the registry, SQL 2005 BC marker file
 #   --no-sql-server      the SQL Server stand-in is not started
+#   --ssms-log ok|ko     SSMSInstall.log in the downloads folder, with the end or the error marker
 set -euo pipefail
 root="$(cd "$(dirname "$0")/.." && pwd)"
 RUN_DIR="${RUN_DIR:-/tmp/galmetor-run}"
 PORT="${SETUP_SERVER_PORT:-18080}"
-fresh=0; gb=1; missing=""; packages=0; sql=1
+fresh=0; gb=1; missing=""; packages=0; sql=1; ssms=""
 export HNETCFG_FIREWALL_ENABLED=true
 while [ $# -gt 0 ]; do
     case "$1" in
@@ -29,6 +30,7 @@ while [ $# -gt 0 ]; do
         --firewall-off) HNETCFG_FIREWALL_ENABLED=false ;;
         --packages-present) packages=1 ;;
         --no-sql-server) sql=0 ;;
+        --ssms-log) ssms="$2"; shift ;;
     esac
     shift
 done
@@ -45,8 +47,13 @@ if [ $gb = 1 ]; then touch "$RUN_DIR/GB/Gb.exe"; else rm -f "$RUN_DIR/GB/Gb.exe"
 # those folders both names, as Windows would.
 ln -sfn FilesInstallazione "$prog/"'FilesInstallazione\'
 ln -sfn C:/Gb/Servizio "$RUN_DIR/"'c:\Gb\Servizio\'
+rm -f "$prog/FilesInstallazione/SSMSInstall.log"
+[ "$ssms" = ok ] && echo "INF-Installazione terminata correttamente" > "$prog/FilesInstallazione/SSMSInstall.log"
+[ "$ssms" = ko ] && echo "ERR-Errore nell'Installazione" > "$prog/FilesInstallazione/SSMSInstall.log"
 
-# The registry: the Run key exists on Windows; the GB install path is there when GB was installed.
+# The registry: the Run key and the user's Environment exist on Windows; the GB install path is
+# there when GB was installed.
+mkdir -p "$RUN_DIR/home/.mono/registry/CurrentUser/environment"
 machine="$RUN_DIR/registry/LocalMachine/software"
 mkdir -p "$machine/microsoft/windows/currentversion/run"
 value() { mkdir -p "$1"; printf '<values><value name="%s" type="string">%s</value></values>\n' "$2" "$3" > "$1/values.xml"; }

@@ -24,6 +24,8 @@ Public Class AmbienteInstallazione
         Environment.SetEnvironmentVariable("WINDOWS_PROGRAMS_LOG", Path.Combine(Root, "windows-programs.log"))
         Environment.SetEnvironmentVariable("PROGRAM_FILES", Root)
         Environment.SetEnvironmentVariable("HNETCFG_FIREWALL_ENABLED", "true")
+        ' A pooled connection would still lead to the SQL Server stand-in of an earlier test.
+        Data.SqlClient.SqlConnection.ClearAllPools()
         Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Microsoft SQL Server\MSSQL10_50.GB_MSSQL_EXPRESS", False)
 
         With GlobalSingleton.Instance()

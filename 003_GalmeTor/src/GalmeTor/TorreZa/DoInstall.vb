@@ -241,7 +241,7 @@ Public Class DoInstall
                 'Avvio installazione GB
                 '***********************************
 
-                If Avvio_Installazione_GB() Then
+                If Avvio_Installazione_GB() = Costanti.EnumEsitoOperazione.OK Then
                     e.DatiEventArgs.Reset(Costanti.EnumStepInstallazione.AVVIO_INSTALLAZIONE_GB)
                     e.DatiEventArgs.EsitoStep = Costanti.EnumEsitoOperazione.OK
                 Else

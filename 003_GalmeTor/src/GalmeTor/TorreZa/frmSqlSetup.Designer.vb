@@ -478,7 +478,6 @@ Partial Class frmSqlSetup
         Me.rbWithSSMS.TabStop = True
         Me.rbWithSSMS.Text = "Installa MS SQL Server e SQL Server Management Studio"
         Me.rbWithSSMS.UseVisualStyleBackColor = False
-        Me.rbWithSSMS.Visible = False
         '
         'rbOnlySQLServer
         '

@@ -12,6 +12,7 @@ Public Class frmSqlSetup
     Private sw As New Stopwatch
     Private G_DownloadsCompleted As Boolean
     Private G_NomeFileInDownloading As String = ""
+    Private G_SSMSTerminato As Boolean
 
     Private Sub frmSqlSetup_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Try
@@ -88,6 +89,7 @@ Public Class frmSqlSetup
 
     Private Sub SetupTerminatoSSMS(ByVal arg As GbEventArgs)
         Try
+            G_SSMSTerminato = True
             UpdateClose()
             Application.DoEvents()
 
@@ -149,6 +151,14 @@ Public Class frmSqlSetup
                     MsgBox("Windows Firewall non è attivo la regola di esclusione MS SQL Server 2008 R2 Express dovrà essere fatta manualmente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "GalmeTor - SQL Setup")
                 Else
                     LogService.INSTANCE.Info(GetCurrentMethod() + " --> Windows Firewall attivato")
+                End If
+                If GlobalSingleton.Instance.InstallaSSMS Then
+                    G_doInstall.InstallaSSMS()
+                    Do Until G_SSMSTerminato
+                        G_doInstall.LogSSMS()
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(1000)
+                    Loop
                 End If
                 GlobalSingleton.Instance.UserConfermaSetupGb = False
                 If GlobalSingleton.Instance.IsGBPresente = False Then
