@@ -153,6 +153,7 @@ Public Class frmSqlSetup
                     LogService.INSTANCE.Info(GetCurrentMethod() + " --> Windows Firewall attivato")
                 End If
                 If GlobalSingleton.Instance.InstallaSSMS Then
+                    G_SSMSTerminato = False
                     G_doInstall.InstallaSSMS()
                     Do Until G_SSMSTerminato
                         G_doInstall.LogSSMS()
