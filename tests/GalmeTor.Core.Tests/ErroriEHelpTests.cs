@@ -3,7 +3,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Windows.Forms;
 using GalmeTor.Core.Business;
 using Mono.Data.Sqlite;
@@ -51,50 +50,23 @@ namespace GalmeTor.Core.Tests
 
     public class SegnalazioneTests
     {
-        internal static int PortaLibera()
-        {
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
-        }
-
-        internal static string Repo()
-        {
-            string cartella = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(cartella, "stubs"))) cartella = Path.GetDirectoryName(cartella.TrimEnd('/'));
-            return cartella;
-        }
-
         [Fact]
         public void LaSegnalazioneArrivaAlServizioOppureFallisce()
         {
             string cartella = Path.Combine(Path.GetTempPath(), "ws-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(cartella);
-            int port = PortaLibera();
-            var info = new ProcessStartInfo("python3", $"{Repo()}/stubs/web-server/server.py --port {port} --root {cartella} --db {cartella}/ws.db") { UseShellExecute = false, RedirectStandardOutput = true };
-            using (Process servizio = Process.Start(info))
+            using (var servizio = new StandIn("web-server/server.py", $"--root {cartella} --db {cartella}/ws.db"))
             {
-                try
-                {
-                    servizio.StandardOutput.ReadLine();
-                    WebRequest.DefaultWebProxy = new WebProxy("http://127.0.0.1:" + port);
+                WebRequest.DefaultWebProxy = new WebProxy("http://127.0.0.1:" + servizio.Port);
 
-                    Assert.True(new GestioneErroriManager().SegnalaErrore("l'indice è fuori", "all'avvio", "C'01"));
+                Assert.True(new GestioneErroriManager().SegnalaErrore("l'indice è fuori", "all'avvio", "C'01"));
 
-                    using (var db = new SqliteConnection($"Data Source={cartella}/ws.db"))
-                    {
-                        db.Open();
-                        var riga = new SqliteCommand("SELECT CodCli, Errore, Note FROM SegnalazioniErrori", db).ExecuteReader();
-                        Assert.True(riga.Read());
-                        Assert.Equal(new object[] { "C'01", "l'indice è fuori", "all'avvio" }, new[] { riga[0], riga[1], riga[2] });
-                    }
-                }
-                finally
+                using (var db = new SqliteConnection($"Data Source={cartella}/ws.db"))
                 {
-                    servizio.Kill();
-                    servizio.WaitForExit();
+                    db.Open();
+                    var riga = new SqliteCommand("SELECT CodCli, Errore, Note FROM SegnalazioniErrori", db).ExecuteReader();
+                    Assert.True(riga.Read());
+                    Assert.Equal(new object[] { "C'01", "l'indice è fuori", "all'avvio" }, new[] { riga[0], riga[1], riga[2] });
                 }
             }
 
@@ -123,7 +95,7 @@ namespace GalmeTor.Core.Tests
             Help.Apri("rossi", pathGb, 5, 2026, "C01", "MSK1", "", 0, 3, false, false, null, false, 0, 0, "", 0);
             Assert.False(File.Exists(link));
 
-            File.Copy(Path.Combine(SegnalazioneTests.Repo(), "stubs", "gbhelp", "GbHelp.exe"), pathGb + "GbHelp.exe");
+            File.Copy(Path.Combine(StandIn.Repo, "stubs", "gbhelp", "GbHelp.exe"), pathGb + "GbHelp.exe");
             Process.Start("chmod", "+x " + pathGb + "GbHelp.exe").WaitForExit();
             const string Base = "$$1-http://www.helpdesk.example/docweb.asp?";
             Assert.Equal(Base + "iddoc=9&IdGruppo=0&CodCli=C01&AnnoDoc=2025&IdAppDoc=7&CodMskDoc=MSKDOC&MatriceDoc=4", Apri(5, "MSK1", "", 9, 3, false));

@@ -1,4 +1,3 @@
-using System.Diagnostics;
 using System.IO;
 using GalmeTor.Core.Business;
 using GalmeTor.Core.DAL.DAOImplementation;
@@ -16,41 +15,30 @@ namespace GalmeTor.Core.Tests
         {
             using (var gb = new GbFolder())
             {
-                int port = SegnalazioneTests.PortaLibera();
                 string dati = gb.PathGb + "sql";
-                var info = new ProcessStartInfo("python3", $"{SegnalazioneTests.Repo()}/stubs/sql-server/server.py --port {port} --udp-port {SegnalazioneTests.PortaLibera()} --sa-password <SQL_PASSWORD> --data {dati} --schema {SegnalazioneTests.Repo()}/002_GalmeTorCore/src/Schema") { UseShellExecute = false, RedirectStandardOutput = true };
-                using (Process sqlServer = Process.Start(info))
+                using (var sqlServer = new StandIn("sql-server/server.py", $"--udp-port {StandIn.PortaLibera()} --sa-password <SQL_PASSWORD> --data {dati} --schema {StandIn.Repo}/002_GalmeTorCore/src/Schema"))
                 {
-                    try
-                    {
-                        sqlServer.StandardOutput.ReadLine();
-                        File.WriteAllText(gb.PathGb + "SqlConnection.gb", "127.0.0.1," + port + "\n");
-                        Directory.CreateDirectory(gb.PathGb + "App/Ditte/D01");
-                        File.WriteAllText(gb.PathGb + "App/Ditte/D01/Dati.Mdf", "");
-                        // As ApriGestioneMessaggio does.
-                        VisualizzaMessaggio.dg.PathGb = gb.PathGb;
-                        Utility.G_DatiGlobali = new DatiGlobali { PathGb = gb.PathGb, Ditta = "D01" };
-                        SettingsHelper.Instance.SetProperties();
-                        // The factory keeps the DAO of the first mode it served in this process.
-                        var manager = new MessaggioManager { DataProviderVisualizzaMessaggio = new SqlVisualizzaMessaggioDAO() };
+                    File.WriteAllText(gb.PathGb + "SqlConnection.gb", "127.0.0.1," + sqlServer.Port + "\n");
+                    Directory.CreateDirectory(gb.PathGb + "App/Ditte/D01");
+                    File.WriteAllText(gb.PathGb + "App/Ditte/D01/Dati.Mdf", "");
+                    // As ApriGestioneMessaggio does.
+                    VisualizzaMessaggio.dg.PathGb = gb.PathGb;
+                    Utility.G_DatiGlobali = new DatiGlobali { PathGb = gb.PathGb, Ditta = "D01" };
+                    SettingsHelper.Instance.SetProperties();
+                    // The factory keeps the DAO of the first mode it served in this process.
+                    var manager = new MessaggioManager { DataProviderVisualizzaMessaggio = new SqlVisualizzaMessaggioDAO() };
 
-                        Assert.True(manager.DareMessaggio(gb.PathGb, "D01", 3, "elena", 5, 2026));
-                        bool disabilitato = false;
-                        manager.disabilitaMessaggio(new VisMessaggio { IdMess = 3, Username = "elena", CodDitta = "D01", Idapp = 5, Anno = 2026 }, ref disabilitato);
-                        Assert.False(manager.DareMessaggio(gb.PathGb, "D01", 3, "elena", 5, 2026));
+                    Assert.True(manager.DareMessaggio(gb.PathGb, "D01", 3, "elena", 5, 2026));
+                    bool disabilitato = false;
+                    manager.disabilitaMessaggio(new VisMessaggio { IdMess = 3, Username = "elena", CodDitta = "D01", Idapp = 5, Anno = 2026 }, ref disabilitato);
+                    Assert.False(manager.DareMessaggio(gb.PathGb, "D01", 3, "elena", 5, 2026));
 
-                        Assert.True(disabilitato);
-                        Assert.Equal(0, gb.Conta("GB_Com.Mdb", "SELECT COUNT(*) FROM VisualizzaMessaggi"));
-                        using (var db = new SqliteConnection($"Data Source={dati}/GB_Com.sqlite"))
-                        {
-                            db.Open();
-                            Assert.Equal(1L, new SqliteCommand("SELECT COUNT(*) FROM VisualizzaMessaggi WHERE Username = 'elena' AND IdMessaggio = 3", db).ExecuteScalar());
-                        }
-                    }
-                    finally
+                    Assert.True(disabilitato);
+                    Assert.Equal(0, gb.Conta("GB_Com.Mdb", "SELECT COUNT(*) FROM VisualizzaMessaggi"));
+                    using (var db = new SqliteConnection($"Data Source={dati}/GB_Com.sqlite"))
                     {
-                        sqlServer.Kill();
-                        sqlServer.WaitForExit();
+                        db.Open();
+                        Assert.Equal(1L, new SqliteCommand("SELECT COUNT(*) FROM VisualizzaMessaggi WHERE Username = 'elena' AND IdMessaggio = 3", db).ExecuteScalar());
                     }
                 }
             }
