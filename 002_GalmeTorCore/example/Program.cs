@@ -32,7 +32,7 @@ namespace GalmeTor.Core.Example
                     {
                         Errore.ApriGestioneErrori(ex.Message, ex.StackTrace, args[1], chiamante, processo != null, processo);
                     }
-                    Console.WriteLine("caller " + (chiamante.IsDisposed ? "closed" : "open") + (processo == null ? "" : ", process " + (processo.HasExited ? "ended" : "running")));
+                    Console.WriteLine("caller " + (chiamante.IsDisposed ? "closed" : "open") + (processo == null ? "" : ", process " + (processo.WaitForExit(1000) ? "ended" : "running")));
                     if (processo != null && !processo.HasExited) processo.Kill();
                     if (!chiamante.IsDisposed) chiamante.Close();
                 };
