@@ -14,13 +14,15 @@
 #   --missing NAME       the setup server lacks the file NAME
 #   --firewall-off       the firewall stand-in reports the firewall off
 #   --packages-present   Access engine and Native Client in the registry, SQL 2005 BC marker file
+#   --packages-downloaded  sqlncli.msi and SQLServer2005_BC.msi in C:\Gb\Servizio, as an earlier run
+#                        downloaded them
 #   --no-sql-server      the SQL Server stand-in is not started
 #   --ssms-log ok|ko     SSMSInstall.log in the downloads folder, with the end or the error marker
 set -euo pipefail
 root="$(cd "$(dirname "$0")/.." && pwd)"
 RUN_DIR="${RUN_DIR:-/tmp/galmetor-run}"
 PORT="${SETUP_SERVER_PORT:-18080}"
-fresh=0; gb=1; missing=""; packages=0; sql=1; ssms=""
+fresh=0; gb=1; missing=""; packages=0; downloaded=0; sql=1; ssms=""
 export HNETCFG_FIREWALL_ENABLED=true
 while [ $# -gt 0 ]; do
     case "$1" in
@@ -29,6 +31,7 @@ while [ $# -gt 0 ]; do
         --missing) missing="$2"; shift ;;
         --firewall-off) HNETCFG_FIREWALL_ENABLED=false ;;
         --packages-present) packages=1 ;;
+        --packages-downloaded) downloaded=1 ;;
         --no-sql-server) sql=0 ;;
         --ssms-log) ssms="$2"; shift ;;
     esac
@@ -63,6 +66,14 @@ if [ $packages = 1 ]; then
     value "$machine/odbc/odbcinst.ini/odbc drivers" "SQL Server Native Client 10.0" Installed
     touch "$RUN_DIR/C:/Gb/Servizio/SQLServer2005_BC_Installed.gb"
     ln -sf C:/Gb/Servizio/SQLServer2005_BC_Installed.gb "$RUN_DIR/"'c:\Gb\Servizio\SQLServer2005_BC_Installed.gb'
+fi
+# File.Exists finds an installer in C:\Gb\Servizio under its Windows name only; a link by that
+# name is laid beside a file that is there (a dangling one would count as downloaded).
+if [ $downloaded = 1 ]; then
+    for file in sqlncli.msi SQLServer2005_BC.msi; do
+        [ -e "$RUN_DIR/C:/Gb/Servizio/$file" ] || echo "stand-in of $file" > "$RUN_DIR/C:/Gb/Servizio/$file"
+        ln -sf "C:/Gb/Servizio/$file" "$RUN_DIR/"'C:\Gb\Servizio\'"$file"
+    done
 fi
 
 # The files of the setup server: stand-ins with the names that DownloadFiles asks for.

@@ -26,6 +26,42 @@ Public Class InstallazioneTests
         End Using
     End Sub
 
+    ''' <summary>The installers of Native Client and SQL 2005 BC as DownloadFiles saves them, each also under its Windows name.</summary>
+    Private Shared Sub PosaPacchettiScaricati(ByVal ambiente As AmbienteInstallazione)
+        For Each msi As String In {"sqlncli.msi", "SQLServer2005_BC.msi"}
+            System.IO.File.WriteAllText(Path.Combine(ambiente.Root, "C:", "Gb", "Servizio", msi), "")
+            Process.Start("ln", "-s C:/Gb/Servizio/" & msi & " " & ambiente.Root & "/'C:\Gb\Servizio\" & msi & "'").WaitForExit()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub IPacchettiAggiuntiviSiInstallanoSeMancano()
+        ' Both installers downloaded, neither package there: msiexec installs both, each leaves its marker file.
+        Using ambiente As New AmbienteInstallazione(), sqlServer As StandIn = AvviaSqlServer(ambiente, "un'altra")
+            PosaPacchettiScaricati(ambiente)
+            ambiente.NuovoDoInstall().InstallWorker()
+
+            Assert.Contains("Progress INSTALLA_PACCHETTI_AGGIUNTIVI OK", ambiente.Eventi)
+            Dim programmi As String = ambiente.ProgrammiAvviati()
+            Assert.Matches("msiexec.exe /i \S*sqlncli.msi /passive IACCEPTSQLNCLILICENSETERMS=YES", programmi)
+            Assert.Matches("msiexec.exe /i \S*SQLServer2005_BC.msi /passive", programmi)
+            Assert.True(System.IO.File.Exists(Path.Combine(ambiente.Root, "C:", "Gb", "Servizio", "sqlncli_Installed.gb")))
+            Assert.True(System.IO.File.Exists(Path.Combine(ambiente.Root, "C:", "Gb", "Servizio", "SQLServer2005_BC_Installed.gb")))
+        End Using
+
+        ' Native Client on the registry and the SQL 2005 BC marker there: msiexec is not started.
+        Using ambiente As New AmbienteInstallazione(), sqlServer As StandIn = AvviaSqlServer(ambiente, "un'altra")
+            PosaPacchettiScaricati(ambiente)
+            Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers", "SQL Server Native Client 10.0", "Installed")
+            Process.Start("touch", ambiente.Root & "/'c:\Gb\Servizio\SQLServer2005_BC_Installed.gb'").WaitForExit()
+            ambiente.NuovoDoInstall().InstallWorker()
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ODBC")
+
+            Assert.Contains("Progress INSTALLA_PACCHETTI_AGGIUNTIVI OK", ambiente.Eventi)
+            Assert.DoesNotContain("msiexec", ambiente.ProgrammiAvviati())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub UnPassoKoFermaLInstallazione()
         ' SQL Server's setup cannot start: the run stops at that step.
