@@ -53,6 +53,12 @@ Public Class AmbienteInstallazione
         Eventi.Add(String.Format("{0} {1} {2}", evento, e.DatiEventArgs.StepEseguito, e.DatiEventArgs.EsitoStep))
     End Sub
 
+    ''' <summary>The Access engine and Native Client on the registry, where ModMain looks; Dispose takes them off.</summary>
+    Public Sub PacchettiSuRegistro()
+        Registry.ClassesRoot.CreateSubKey("Microsoft.ACE.OLEDB.12.0").SetValue("", "Microsoft Office 12.0 Access Database Engine OLE DB Provider")
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers").SetValue("SQL Server Native Client 10.0", "Installed")
+    End Sub
+
     ''' <summary>What the Windows programs' stand-ins recorded, once the awaited text is there.</summary>
     Public Function ProgrammiAvviati(Optional ByVal atteso As String = "") As String
         Dim file As String = Path.Combine(Root, "windows-programs.log")
@@ -67,6 +73,8 @@ Public Class AmbienteInstallazione
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = cartellaCorrente
         Environment.SetEnvironmentVariable("PATH", pathDiPrima)
+        Registry.ClassesRoot.DeleteSubKeyTree("Microsoft.ACE.OLEDB.12.0", False)
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ODBC", False)
         Process.Start("rm", "-rf " & Root).WaitForExit()
     End Sub
 

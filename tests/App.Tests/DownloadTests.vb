@@ -65,21 +65,13 @@ Public Class DownloadTests
         End Using
 
         Using ambiente As New AmbienteInstallazione()
-            Dim chiave = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("Microsoft.ACE.OLEDB.12.0")
-            Dim odbc = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers")
-            Try
-                chiave.SetValue("", "Microsoft Office 12.0 Access Database Engine OLE DB Provider")
-                odbc.SetValue("SQL Server Native Client 10.0", "Installed")
-                Dim richieste As String = ""
+            ambiente.PacchettiSuRegistro()
+            Dim richieste As String = ""
 
-                Scarica(ambiente, richieste)
+            Scarica(ambiente, richieste)
 
-                Assert.Equal({"/Servizio/DatabaseBrowserPortable.paf.exe", "/Servizio/InstallazioneSQLServer2008/SQLEXPR_x86_ENU.exe", "/Servizio/SQLServer2005_BC_x64.msi"},
-                             richieste.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(r) r.StartsWith("GET")).Select(Function(r) r.Substring(r.IndexOf("/Servizio/"))))
-            Finally
-                chiave.DeleteValue("", False)
-                odbc.DeleteValue("SQL Server Native Client 10.0", False)
-            End Try
+            Assert.Equal({"/Servizio/DatabaseBrowserPortable.paf.exe", "/Servizio/InstallazioneSQLServer2008/SQLEXPR_x86_ENU.exe", "/Servizio/SQLServer2005_BC_x64.msi"},
+                         richieste.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(r) r.StartsWith("GET")).Select(Function(r) r.Substring(r.IndexOf("/Servizio/"))))
         End Using
     End Sub
 

@@ -49,13 +49,12 @@ Public Class InstallazioneTests
             Assert.True(System.IO.File.Exists(Path.Combine(ambiente.Root, "C:", "Gb", "Servizio", "SQLServer2005_BC_Installed.gb")))
         End Using
 
-        ' Native Client on the registry and the SQL 2005 BC marker there: msiexec is not started.
+        ' Access engine and Native Client on the registry, the SQL 2005 BC marker there: msiexec is not started.
         Using ambiente As New AmbienteInstallazione(), sqlServer As StandIn = AvviaSqlServer(ambiente, "un'altra")
             PosaPacchettiScaricati(ambiente)
-            Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers", "SQL Server Native Client 10.0", "Installed")
+            ambiente.PacchettiSuRegistro()
             Process.Start("touch", ambiente.Root & "/'c:\Gb\Servizio\SQLServer2005_BC_Installed.gb'").WaitForExit()
             ambiente.NuovoDoInstall().InstallWorker()
-            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\ODBC")
 
             Assert.Contains("Progress INSTALLA_PACCHETTI_AGGIUNTIVI OK", ambiente.Eventi)
             Assert.DoesNotContain("msiexec", ambiente.ProgrammiAvviati())
