@@ -36,8 +36,8 @@ namespace GalmeTor.Core
             // company, application and year; ShowDialog blocks until it closes.
             if (messMan.DareMessaggio(pathGB, ditta, idMess, UtenteUsername, idApp, anno))
             {
-                frmMessaggi frmMess = new frmMessaggi(pathGB, ditta, UtenteUsername, idMess, idApp, anno);
-                frmMess.ShowDialog();
+                using (frmMessaggi frmMess = new frmMessaggi(pathGB, ditta, UtenteUsername, idMess, idApp, anno))
+                    frmMess.ShowDialog();
             }
         }
     }

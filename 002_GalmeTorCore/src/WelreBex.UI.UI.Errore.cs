@@ -16,13 +16,15 @@ namespace  GalmeTor.Core
         {
             String errore = String.Format("{0}\n{1}", erroreMessage, erroreStackTrace);
 
-            frmErrore fErr = new frmErrore(errore,codiceCliente);
-            fErr.ShowDialog();
-            if (fErr.result == 1)
+            using (frmErrore fErr = new frmErrore(errore,codiceCliente))
             {
-                frmChiamante.Close();
-                if (CloseProject)
-                    processo.Kill();
+                fErr.ShowDialog();
+                if (fErr.result == 1)
+                {
+                    frmChiamante.Close();
+                    if (CloseProject)
+                        processo.Kill();
+                }
             }
         }
     }

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using GalmeTor.Core.Business;
@@ -51,7 +52,7 @@ namespace GalmeTor.Core.Tests
                 Assert.Equal(griglia.ActiveSheet.GetPreferredCellSize(0, 0).Height, griglia.Height);
                 Assert.True(griglia.Height > 14, "the text wraps on more than one line");
                 Assert.Equal(griglia.Top + griglia.Height + 15, pannello.Top);
-                Assert.Equal(griglia.Top + griglia.Height + 15 + pannello.Height + 15, form.Height);
+                Assert.Equal(griglia.Top + griglia.Height + 15 + pannello.Height + 15, form.ClientSize.Height);
             }
         }
 
@@ -67,6 +68,53 @@ namespace GalmeTor.Core.Tests
             Assert.True(disabilitato);
             Assert.Equal(1, gb.Conta("GB_Com.Mdb", "SELECT COUNT(*) FROM VisualizzaMessaggi WHERE IdMessaggio = 7 AND Username = 'bruno' AND CodDitta = 'D01' AND idApp = 5 AND Anno = 2026"));
             Assert.False(new MessaggioManager().DareMessaggio(gb.PathGb, "D01", 7, "bruno", 5, 2026));
+        }
+
+        /// <summary>
+        /// Ticks the box and presses OK; returns the text of the message box that follows, which a
+        /// timer reads and closes, since it is modal.
+        /// </summary>
+        private static string OkConSpunta(frmMessaggi form)
+        {
+            string testo = null;
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                Form avviso = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && f.Visible);
+                if (avviso == null) return;
+                timer.Stop();
+                testo = (string)avviso.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(avviso);
+                avviso.Close();
+            };
+            form.Show();
+            Campo<CheckBox>(form, "chkNonVisualizzare").Checked = true;
+            timer.Start();
+            Campo<Button>(form, "cmdOK").PerformClick();
+            timer.Dispose();
+            Assert.False(form.Visible);
+            return testo;
+        }
+
+        [Fact]
+        public void LOkConLaSpuntaAvvisaDelRifiutoOppureDellErrore()
+        {
+            using (var form = new frmMessaggi(gb.PathGb, "D01", "franco", 7, 5, 2026))
+                Assert.StartsWith("E' possibile riabilitare i messaggi disabilitati", OkConSpunta(form));
+
+            // SQL Server mode, with a server that refuses the Core's sa login.
+            using (var sqlServer = new StandIn("sql-server/server.py", $"--udp-port {StandIn.PortaLibera()} --sa-password altra --data {gb.PathGb}sql"))
+            {
+                File.WriteAllText(gb.PathGb + "SqlConnection.gb", "127.0.0.1," + sqlServer.Port + "\n");
+                Directory.CreateDirectory(gb.PathGb + "App/Ditte/D01");
+                File.WriteAllText(gb.PathGb + "App/Ditte/D01/Dati.Mdf", "");
+                using (var form = new frmMessaggi(gb.PathGb, "D01", "gino", 7, 5, 2026))
+                {
+                    Campo<MessaggioManager>(form, "manMes").DataProviderVisualizzaMessaggio = new SqlVisualizzaMessaggioDAO();
+                    Assert.StartsWith("Si è verificato un errore", OkConSpunta(form));
+                }
+                File.Delete(gb.PathGb + "SqlConnection.gb");
+            }
+            Assert.Equal(1, gb.Conta("GB_Com.Mdb", "SELECT COUNT(*) FROM VisualizzaMessaggi WHERE Username IN ('franco', 'gino')"));
         }
 
         [Fact]

@@ -229,11 +229,13 @@ namespace GalmeTor.Core.UI
 			// keeps Report until Termina or Continua overwrites it.
 			result = (int) frmErroreResult.Report;
 			// Takes the customer code first, the reverse of this form's constructor order.
-			frmErroreInvio frmerroreinvio = new frmErroreInvio(codiceCliente, erroreDaComunicare);
-			frmerroreinvio.ShowDialog();
-			if (frmerroreinvio.segnalato)
+			using (frmErroreInvio frmerroreinvio = new frmErroreInvio(codiceCliente, erroreDaComunicare))
 			{
-				this.Close();
+				frmerroreinvio.ShowDialog();
+				if (frmerroreinvio.segnalato)
+				{
+					this.Close();
+				}
 			}
 		}
 

@@ -87,7 +87,14 @@ namespace GalmeTor.Core.UI
                         visMess.IdMess = this.idMessaggio;
                         visMess.Username = this.dg.Utente;
                         
-                        manMes.disabilitaMessaggio(visMess, ref err);
+                        try
+                        {
+                            manMes.disabilitaMessaggio(visMess, ref err);
+                        }
+                        catch (Exception)
+                        {
+                            // The DAO has left err false, so the message below reports the failure.
+                        }
 
                         if (err)
                         {
@@ -114,7 +121,7 @@ namespace GalmeTor.Core.UI
         /// <summary>
         /// mess must not be null. Fits the grid to the text, puts the panel 15 px below it and
         /// sizes the form around both. E.g. grid Top 12 with preferred height 100 gives panel Top
-        /// 127 and form Height 12+100+15+77+15 = 219.
+        /// 127 and client height 12+100+15+77+15 = 219.
         /// </summary>
         private void caricaMessaggioInForm(Messaggio mess)
         {
@@ -124,7 +131,7 @@ namespace GalmeTor.Core.UI
             this.grMessaggio.Height = s.Height;
 
             this.pnlControlli.Top = this.grMessaggio.Top + this.grMessaggio.Height + 15;
-            this.Height = this.grMessaggio.Top + this.grMessaggio.Height + 15 + this.pnlControlli.Height + 15;
+            this.ClientSize = new Size(this.ClientSize.Width, this.grMessaggio.Top + this.grMessaggio.Height + 15 + this.pnlControlli.Height + 15);
             // Giving the grid and cell the form's colour makes the read-only cell read as plain
             // text.
             this.grMessaggio.BackColor = this.BackColor;
