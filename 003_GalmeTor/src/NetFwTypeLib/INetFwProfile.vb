@@ -6,7 +6,7 @@ Namespace NetFwTypeLib
     ''' <summary>
     ''' Read by WindowsFirewallAttivo to tell whether the current profile has the firewall on.
     ''' </summary>
-    <ComImport(), InterfaceType(ComInterfaceType.InterfaceIsDual), Guid("174A0DDA-E9F9-449D-993B-21AB667CA456")> _
+    <ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), Guid("174A0DDA-E9F9-449D-993B-21AB667CA456")> _
     Public Interface INetFwProfile
         <DispId(2)> _
         Property FirewallEnabled As Boolean

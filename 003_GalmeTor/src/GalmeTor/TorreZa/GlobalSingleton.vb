@@ -8,8 +8,8 @@ Public Class GlobalSingleton
     Private _esitiStep As New Dictionary(Of Costanti.EnumStepInstallazione, Costanti.EnumEsitoOperazione)
     Private _filesToDownloads As New Dictionary(Of String, FileInfoProperties)
     Private _controlloInCorso As Boolean = False
-    Private _nomeUtente As String = "\saea\d_bixpostolo\zCorsoLinguaInglese"
-    Private _passwordUtente As String = "S03Nd19"
+    Private _nomeUtente As String = String.Empty
+    Private _passwordUtente As String = String.Empty
 
     Public PathFissaServizio As String = "C:\Gb\Servizio\"
     Private _isGBPresente As Boolean = False

@@ -267,9 +267,8 @@ Module ModMain
         Dim risultato As String = ""
 
         Try
-            ' Opened writable, so a missing key or denied write access throws, and the function
-            ' returns "".
-            risultato = Registry.LocalMachine.OpenSubKey("SOFTWARE\GalmeTor S.p.A.\PathInstallazione", True).GetValue("Path", "").ToString()
+            ' Opened for reading only. A missing key throws, and the function returns "".
+            risultato = Registry.LocalMachine.OpenSubKey("SOFTWARE\GalmeTor S.p.A.\PathInstallazione", False).GetValue("Path", "").ToString()
         Catch ex As Exception
             LogService.INSTANCE.Errore(ex.Message)
             LogService.INSTANCE.Errore(ex.StackTrace)
@@ -283,9 +282,9 @@ Module ModMain
         Dim stringa As String = ""
 
         Try
-            ' Looks for the GalmeTor.TorreZa entry in the machine-wide Run key. The key is
-            ' opened writable, so denied access also gives False.
-            stringa = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True).GetValue("GalmeTor.TorreZa", "").ToString
+            ' Looks for the GalmeTor.TorreZa entry in the machine-wide Run key, opened for reading
+            ' only.
+            stringa = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", False).GetValue("GalmeTor.TorreZa", "").ToString
 
             If Len(stringa) > 0 Then
                 risultato = True
@@ -423,7 +422,9 @@ Module ModMain
                 ' A mapped network drive has a key under HKCU\Network with a non-empty RemotePath.
                 ' A local drive has no key, so the call on Nothing throws and the Catch returns
                 ' True.
-                stringa = Registry.CurrentUser.OpenSubKey("Network\" & pathInstallazione.Substring(0, 1), False).GetValue("RemotePath", "").ToString
+                Using chiave As RegistryKey = Registry.CurrentUser.OpenSubKey("Network\" & pathInstallazione.Substring(0, 1), False)
+                    stringa = chiave.GetValue("RemotePath", "").ToString
+                End Using
 
                 If Len(stringa) = 0 Then
                     risultato = True

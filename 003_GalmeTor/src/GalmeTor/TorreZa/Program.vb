@@ -102,8 +102,9 @@ Public Class Program
                 End
             Else
                 LogService.INSTANCE.Info("Chiave su registro presente la elimino")
-                Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run\", True)
-                key.DeleteValue("GalmeTor.TorreZa", False)
+                Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run\", True)
+                    key.DeleteValue("GalmeTor.TorreZa", False)
+                End Using
                 LogService.INSTANCE.Info("Chiave su registro eliminata")
             End If
 

@@ -123,6 +123,7 @@ Public Class frmSqlSetup
             End If
             frmSqlSetup_FormClosing(Me, New FormClosingEventArgs(CloseReason.UserClosing, False))
         Catch ex As Exception
+            LogService.INSTANCE.Errore(GetCurrentMethod() + " --> ERRORE " + ex.Message + " " + ex.StackTrace)
         End Try
     End Sub
 
@@ -137,7 +138,9 @@ Public Class frmSqlSetup
 
                 Me.Invoke(Sub()
                               btnVisLog.Visible = True
+                              btnVisLog.Enabled = True
                               btnReRun.Visible = True
+                              btnReRun.Enabled = True
                           End Sub)
                 MsgBox("MS SQL Server non installato." + vbNewLine + "Visualizzare il log per dettagli oppure cliccare su 'Re-run Step'.", MsgBoxStyle.Critical, "GalmeTor - SQL Setup")
                 LogService.INSTANCE.Info(GetCurrentMethod() + " --> EXIT Esito KO")
@@ -578,7 +581,7 @@ Public Class frmSqlSetup
             GlobalSingleton.Instance.FilesToDownloads.Item(G_NomeFileInDownloading).BytesReceived = e.BytesReceived
         End If
 
-        UpdateProgress(CInt(100 * e.BytesReceived / e.TotalBytesToReceive))
+        UpdateProgress(e.ProgressPercentage)
     End Sub
 
     Private Sub Completed(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs)
