@@ -72,7 +72,7 @@ namespace GalmeTor.Core.Tests
 
         /// <summary>
         /// Ticks the box and presses OK; returns the text of the message box that follows, which a
-        /// timer reads and closes, since it is modal.
+        /// timer reads and closes (again, until it is gone), since it is modal.
         /// </summary>
         private static string OkConSpunta(frmMessaggi form)
         {
@@ -82,7 +82,6 @@ namespace GalmeTor.Core.Tests
             {
                 Form avviso = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && f.Visible);
                 if (avviso == null) return;
-                timer.Stop();
                 testo = (string)avviso.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(avviso);
                 avviso.Close();
             };
