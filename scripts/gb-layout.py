@@ -8,7 +8,7 @@ GB_COM.MDB) as links, as a Windows disk would give them.
 import os, sqlite3, sys
 
 root = os.path.dirname(os.path.dirname(os.path.abspath(__file__)))
-schema = os.path.join(root, "002_GalmeTorCore", "src", "Schema")
+schema = os.path.join(root, "GalmeTor.Core", "src", "Schema")
 gb, idmess, text = sys.argv[1], int(sys.argv[2]), sys.argv[3]
 app = os.path.join(gb, "App")
 os.makedirs(app, exist_ok=True)

@@ -43,7 +43,7 @@ dotnet build -v q -nologo "$root/stubs/HNetCfg/HNetCfg.vbproj" >/dev/null
 prog="$RUN_DIR/GB/Prog/GB_SqlSetup"
 mkdir -p "$prog/FilesInstallazione" "$RUN_DIR/home" "$RUN_DIR/C:/Gb/Servizio"
 [ -e "$RUN_DIR/c:" ] || ln -s "C:" "$RUN_DIR/c:"
-cp -r "$root/003_GalmeTor/src/bin/Debug/net48/." "$root/stubs/HNetCfg/bin/Debug/net48/HNetCfg.dll" "$prog/"
+cp -r "$root/GalmeTor.TorreZa/src/bin/Debug/net48/." "$root/stubs/HNetCfg/bin/Debug/net48/HNetCfg.dll" "$prog/"
 if [ $gb = 1 ]; then touch "$RUN_DIR/GB/Gb.exe"; else rm -f "$RUN_DIR/GB/Gb.exe"; fi
 # Mono maps the backslashes of a Windows path for some calls and not for others: File.Exists keeps
 # c:\Gb\Servizio\ as one name, a working directory keeps its trailing backslash. The disk gives
@@ -90,7 +90,7 @@ servers=$!
 if [ $sql = 1 ]; then
     # The sa password is the one the setup program installs with and connects with.
     python3 "$root/stubs/sql-server/server.py" --port "${SQL_SERVER_PORT:-14330}" --sa-password '<SA_PASSWORD>' \
-        --data "$RUN_DIR/sql-server" --schema "$root/002_GalmeTorCore/src/Schema" > "$RUN_DIR/sql-server.log" 2>&1 &
+        --data "$RUN_DIR/sql-server" --schema "$root/GalmeTor.Core/src/Schema" > "$RUN_DIR/sql-server.log" 2>&1 &
     servers="$servers $!"
 fi
 trap 'kill $servers 2>/dev/null' EXIT

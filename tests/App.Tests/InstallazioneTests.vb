@@ -4,7 +4,7 @@ Imports Mono.Data.Sqlite
 Public Class InstallazioneTests
 
     Private Shared Function AvviaSqlServer(ByVal ambiente As AmbienteInstallazione, ByVal password As String) As StandIn
-        Return New StandIn("sql-server/server.py", "--sa-password", password, "--data", Path.Combine(ambiente.Root, "sql"), "--schema", Path.Combine(StandIn.Repo, "002_GalmeTorCore", "src", "Schema"))
+        Return New StandIn("sql-server/server.py", "--sa-password", password, "--data", Path.Combine(ambiente.Root, "sql"), "--schema", Path.Combine(StandIn.Repo, "GalmeTor.Core", "src", "Schema"))
     End Function
 
     <Fact>

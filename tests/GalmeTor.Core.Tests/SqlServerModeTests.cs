@@ -16,7 +16,7 @@ namespace GalmeTor.Core.Tests
             using (var gb = new GbFolder())
             {
                 string dati = gb.PathGb + "sql";
-                using (var sqlServer = new StandIn("sql-server/server.py", $"--udp-port {StandIn.PortaLibera()} --sa-password <SQL_PASSWORD> --data {dati} --schema {StandIn.Repo}/002_GalmeTorCore/src/Schema"))
+                using (var sqlServer = new StandIn("sql-server/server.py", $"--udp-port {StandIn.PortaLibera()} --sa-password <SQL_PASSWORD> --data {dati} --schema {StandIn.Repo}/GalmeTor.Core/src/Schema"))
                 {
                     File.WriteAllText(gb.PathGb + "SqlConnection.gb", "127.0.0.1," + sqlServer.Port + "\n");
                     Directory.CreateDirectory(gb.PathGb + "App/Ditte/D01");
