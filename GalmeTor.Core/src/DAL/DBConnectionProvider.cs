@@ -19,7 +19,7 @@ namespace GalmeTor.Core.DAL
 
         private DBConnectionProvider() 
         {
-            map.Add(DataBaseConnectionType.DBFIX, new DbFixConnectionProvidercs());
+            map.Add(DataBaseConnectionType.DBFIX, new DbFixConnectionProvider());
             map.Add(DataBaseConnectionType.DBCOM, new DbComConnectionProvider());
         }
 

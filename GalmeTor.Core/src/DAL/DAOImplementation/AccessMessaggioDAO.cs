@@ -19,7 +19,7 @@ namespace GalmeTor.Core.DAL.DAOImplementation
                 if (this.connFix == null)
                 {
                     Dictionary<String, Object> param = new Dictionary<String, Object>();
-                    param.Add(DbFixConnectionProvidercs.Parameter.PathGB.ToString(), VisualizzaMessaggio.dg.PathGb);
+                    param.Add(DbFixConnectionProvider.Parameter.PathGB.ToString(), VisualizzaMessaggio.dg.PathGb);
                     connFix = (OleDbConnection)DBConnectionProvider.INSTANCE.getConnection(DBConnectionProvider.DataBaseConnectionType.DBFIX, param);
                 }
 

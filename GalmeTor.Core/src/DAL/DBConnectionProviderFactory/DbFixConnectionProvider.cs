@@ -11,7 +11,7 @@ namespace GalmeTor.Core.DAL.DBConnectionProviderFactory
     /// Provvede a ritornare una connessione come oggetto <code> OleDbConnection </code>
     /// al database di installazione.
     /// </summary>
-    class DbFixConnectionProvidercs : IDBConnectionProvider
+    class DbFixConnectionProvider : IDBConnectionProvider
     {
         private const string OLEDB_NAMESPACE = "System.Data.OleDb";
 
@@ -34,7 +34,7 @@ namespace GalmeTor.Core.DAL.DBConnectionProviderFactory
             string connectionString = Properties.Settings.Default["DbFix_ConnString"].ToString();
             // A "{PathGB}" placeholder in the setting is replaced with the given path. A string
             // that already holds the full path passes through unchanged.
-            connectionString = connectionString.Replace("{PathGB}", paramMap[DbFixConnectionProvidercs.Parameter.PathGB.ToString()].ToString());
+            connectionString = connectionString.Replace("{PathGB}", paramMap[DbFixConnectionProvider.Parameter.PathGB.ToString()].ToString());
 
 
             // Always returns an unopened OLE DB connection. The caller opens and closes it.
