@@ -65,11 +65,11 @@ namespace GalmeTor.Core.Business
 
 
         }
-        public void disabilitaMessaggio(VisMessaggio visMess, ref bool messaggioDisalitiato)
+        public void disabilitaMessaggio(VisMessaggio visMess, ref bool messaggioDisabilitato)
         {
             try
             {
-                DataProviderVisualizzaMessaggio.DisabilitaMessaggio(visMess, ref messaggioDisalitiato);
+                DataProviderVisualizzaMessaggio.DisabilitaMessaggio(visMess, ref messaggioDisabilitato);
             }
             catch (Exception ex)
             {

@@ -76,7 +76,7 @@ namespace GalmeTor.Core.DAL.DAOImplementation
         /// Sets the ref flag to true only after a successful insert. On failure it sets the flag to
         /// false and rethrows.
         /// </summary>
-        public void DisabilitaMessaggio(VisMessaggio visMess, ref Boolean messaggioDisalitiato)
+        public void DisabilitaMessaggio(VisMessaggio visMess, ref Boolean messaggioDisabilitato)
         {
             ConnCom.Open();
             try
@@ -86,12 +86,12 @@ namespace GalmeTor.Core.DAL.DAOImplementation
                 OleDbCommand cmdSelect = new OleDbCommand(query, ConnCom);
                 cmdSelect = ParametrizzaDati(cmdSelect, visMess);
                 cmdSelect.ExecuteNonQuery();
-                messaggioDisalitiato = true;
+                messaggioDisabilitato = true;
 
             }
             catch (Exception err)
             {
-                messaggioDisalitiato = false;
+                messaggioDisabilitato = false;
                 throw err;
             }
             finally

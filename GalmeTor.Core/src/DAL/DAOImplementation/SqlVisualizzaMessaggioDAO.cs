@@ -75,7 +75,7 @@ namespace GalmeTor.Core.DAL.DAOImplementation
         /// Records that the user dismissed the notice. The ref flag is true only after the insert
         /// ran. On any failure it is set to false before the exception is rethrown.
         /// </summary>
-        public void DisabilitaMessaggio(VisMessaggio visMess, ref Boolean messaggioDisalitiato)
+        public void DisabilitaMessaggio(VisMessaggio visMess, ref Boolean messaggioDisabilitato)
         {
             ConnCom.Open();
             try
@@ -85,12 +85,12 @@ namespace GalmeTor.Core.DAL.DAOImplementation
                 SqlCommand cmdSelect = new SqlCommand(query, ConnCom);
                 cmdSelect = ParametrizzaDati(cmdSelect, visMess);
                 cmdSelect.ExecuteNonQuery();
-                messaggioDisalitiato = true;
+                messaggioDisabilitato = true;
 
             }
             catch (Exception err)
             {
-                messaggioDisalitiato = false;
+                messaggioDisabilitato = false;
                 throw err;
             }
             finally

@@ -10,7 +10,7 @@ namespace GalmeTor.Core.DAL.DAOInterface
     public interface IVisualizzaMessaggio
     {
 
-        void DisabilitaMessaggio(VisMessaggio visMess, ref bool messaggioDisalitiato);
+        void DisabilitaMessaggio(VisMessaggio visMess, ref bool messaggioDisabilitato);
         bool DareMessaggio(DatiGlobali datiglob, Int32 idmess);
 
 
