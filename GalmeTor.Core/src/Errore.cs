@@ -9,7 +9,7 @@ namespace  GalmeTor.Core
 
         /// <summary>
         /// Shows the error dialog with the message and stack trace on separate lines. If the user
-        /// chooses result 1, the caller form is closed. When CloseProject is true, the given
+        /// chooses Termina, the caller form is closed. When CloseProject is true, the given
         /// process is also killed, so processo must not be null in that case.
         /// </summary>
         public static void ApriGestioneErrori(String erroreMessage, String erroreStackTrace, String codiceCliente, Form frmChiamante, Boolean CloseProject, Process processo)
@@ -19,7 +19,7 @@ namespace  GalmeTor.Core
             using (frmErrore fErr = new frmErrore(errore,codiceCliente))
             {
                 fErr.ShowDialog();
-                if (fErr.result == 1)
+                if (fErr.result == (int)frmErroreResult.Terminate)
                 {
                     frmChiamante.Close();
                     if (CloseProject)

@@ -158,10 +158,10 @@ namespace GalmeTor.Core
                 }
 
                 System.Diagnostics.Process myProcess = new System.Diagnostics.Process();
-                myProcess.EnableRaisingEvents = false; ;
+                myProcess.EnableRaisingEvents = false;
                 myProcess.StartInfo.UseShellExecute = false;
                 myProcess.StartInfo.RedirectStandardOutput = true;
-                myProcess.StartInfo.FileName = pathGb + "GbHelp.exe"; ;
+                myProcess.StartInfo.FileName = pathGb + "GbHelp.exe";
                 // Arguments are comma-separated (URL, user, machine), so a comma inside any value
                 // shifts the fields.
                 myProcess.StartInfo.Arguments = pathApertura + "," + userName + "," + Environment.MachineName;

@@ -36,7 +36,6 @@ namespace GalmeTor.Core
                 // company's Dati.Mdf exist. Otherwise both databases fall back to Access.
                 if (File.Exists(pathGb + @"\App\Ditte\" + Utility.G_DatiGlobali.Ditta + @"\Dati.Mdf") == true)
                 {
-                    Int32 i = 0;
                     string s = string.Empty;
                     string riga;
                     StreamReader Lettore = new StreamReader(pathGb + "SqlConnection.gb");
@@ -45,7 +44,6 @@ namespace GalmeTor.Core
                     while ((riga = Lettore.ReadLine()) != null)
                     {
                         s = riga;
-                        i = i + 1;
                     }
                     Lettore.Close();
                     doSqlServerMode(s);

@@ -123,12 +123,12 @@ namespace GalmeTor.Core.DAL.DAOImplementation
                 OleDbCommand cmd = new OleDbCommand(query, ConnCom);
                 // Parameters are positional here as well. The order of the Add calls must follow
                 // the WHERE clause: Username, IdMessaggio, idApp, Anno, then CodDitta.
-                cmd.Parameters.AddWithValue("@Username", (object)datiglob.Utente ?? "");
+                cmd.Parameters.AddWithValue("@Username", datiglob.Utente ?? "");
                 cmd.Parameters.AddWithValue("@IdMessaggio", idmess);
                 cmd.Parameters.AddWithValue("@idApp", datiglob.Idapp);
                 cmd.Parameters.AddWithValue("@Anno", datiglob.Anno);
                 if (datiglob.Ditta != "")
-                    cmd.Parameters.AddWithValue("@CodDitta", (object)datiglob.Ditta ?? "");
+                    cmd.Parameters.AddWithValue("@CodDitta", datiglob.Ditta ?? "");
                 OleDbDataReader rdr = cmd.ExecuteReader();
                 if (rdr.Read())
                     farevedere = false;

@@ -123,12 +123,12 @@ namespace GalmeTor.Core.DAL.DAOImplementation
                 SqlCommand cmd = new SqlCommand(query, ConnCom);
                 // A null user is sent as an empty string, so it only matches rows stored with an
                 // empty username.
-                cmd.Parameters.AddWithValue("@Username", (object)datiglob.Utente ?? "");
+                cmd.Parameters.AddWithValue("@Username", datiglob.Utente ?? "");
                 cmd.Parameters.AddWithValue("@IdMessaggio", idmess);
                 cmd.Parameters.AddWithValue("@idApp", datiglob.Idapp);
                 cmd.Parameters.AddWithValue("@Anno", datiglob.Anno);
                 if (datiglob.Ditta != "")
-                    cmd.Parameters.AddWithValue("@CodDitta", (object)datiglob.Ditta ?? "");
+                    cmd.Parameters.AddWithValue("@CodDitta", datiglob.Ditta ?? "");
                 SqlDataReader rdr = cmd.ExecuteReader();
                 // One matching row is enough to hide the notice. Duplicate dismissals change
                 // nothing.
