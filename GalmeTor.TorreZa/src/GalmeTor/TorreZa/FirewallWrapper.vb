@@ -5,10 +5,7 @@ Public Class FirewallWrapper
     Private Const CLSID_FIREWALL_MANAGER As String = "{304CE942-6E39-40D8-943A-B913C40C9CD4}"
 
     Public Shared Function GetFirewallManager() As NetFwTypeLib.INetFwMgr
-        Dim firewallManager As NetFwTypeLib.INetFwMgr = TryCast(CreateObject("HNetCfg.FwMgr"), _
-        NetFwTypeLib.INetFwMgr)
-
-        Return firewallManager
+        Return TryCast(CreateObject("HNetCfg.FwMgr"), NetFwTypeLib.INetFwMgr)
     End Function
 End Class
 End Namespace

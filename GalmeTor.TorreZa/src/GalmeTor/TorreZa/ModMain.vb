@@ -74,7 +74,6 @@ Module ModMain
             Dim stackTrace As StackTrace = New StackTrace()
 
             ' get calling method name
-            Dim stackFrame As StackFrame = stackTrace.GetFrame(1)
             ' Frame 1 is the caller, so the result names the calling method, for example
             ' "ModMain.SSMSInstallato".
             Dim methodBase As System.Reflection.MethodBase = stackTrace.GetFrame(1).GetMethod()

@@ -346,7 +346,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep1.Text
                                   lblDescrizioneStep.Text = My.Settings.TIPO_INSTALLAZIONE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                               End Sub)
 
                 Case EnumStepInstallazione.DOWNLOAD_FILES
@@ -355,7 +355,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep2.Text
                                   lblDescrizioneStep.Text = My.Settings.DOWNLOAD_FILES
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                               End Sub)
 
@@ -363,7 +363,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep3.Text
                                   lblDescrizioneStep.Text = My.Settings.VERIFICHE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                               End Sub)
@@ -372,7 +372,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep4.Text
                                   lblDescrizioneStep.Text = My.Settings.VERIFICHE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -382,7 +382,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep5.Text
                                   lblDescrizioneStep.Text = My.Settings.VERIFICHE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -393,7 +393,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep6.Text
                                   lblDescrizioneStep.Text = My.Settings.VERIFICHE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -405,7 +405,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep7.Text
                                   lblDescrizioneStep.Text = My.Settings.VERIFICHE
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -418,7 +418,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep8.Text
                                   lblDescrizioneStep.Text = My.Settings.INIZIO_INSTALLAZIONE_SQL_SERVER
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -433,7 +433,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep9.Text
                                   lblDescrizioneStep.Text = My.Settings.SET_DEFAULT_LANGUAGE_SA
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -449,7 +449,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep10.Text
                                   lblDescrizioneStep.Text = My.Settings.SET_REGOLA_FIREWALL
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -465,7 +465,7 @@ Public Class frmSqlSetup
                     Me.Invoke(Sub()
                                   lblTitolo.Text = lblStep11.Text
                                   lblDescrizioneStep.Text = My.Settings.AVVIO_INSTALLAZIONE_GB
-                                  lblStep1.Font = New System.Drawing.Font("Verdana", 9.75!, System.Drawing.FontStyle.Bold)
+                                  lblStep1.Font = New System.Drawing.Font(G_FONT, G_FONT_SIZE, System.Drawing.FontStyle.Bold)
                                   lblStep2.Font = lblStep1.Font
                                   lblStep3.Font = lblStep1.Font
                                   lblStep4.Font = lblStep1.Font
@@ -499,9 +499,6 @@ Public Class frmSqlSetup
 
     Private Sub btnOk_Click(sender As Object, e As System.EventArgs) Handles btnOk.Click
         'inizio installazione
-        Dim tipoInstallazione As String = ""
-
-        Dim messaggio As New System.Text.StringBuilder
         Try
             LogService.INSTANCE.Info(GetCurrentMethod() + " --> INIZIO")
             If My.Computer.FileSystem.FileExists(GlobalSingleton.Instance.PathDownloads + "SqlInstall.log") Then
@@ -836,9 +833,9 @@ Public Class frmSqlSetup
                 Me.PBSplash.Style = ProgressBarStyle.Marquee
             Else
                 Me.PBSplash.Style = ProgressBarStyle.Blocks
-                Me.PBSplash.Maximum = 100
-                If (progress > 100) Then
-                    progress = 100
+                Me.PBSplash.Maximum = G_MAX_PROGRESS_BAR
+                If (progress > G_MAX_PROGRESS_BAR) Then
+                    progress = G_MAX_PROGRESS_BAR
                 End If
                 Me.PBSplash.Value = progress
 
