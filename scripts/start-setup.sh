@@ -6,7 +6,7 @@
 # the HTTP proxy), the Windows programs (on PATH, recording into $RUN_DIR/windows-programs.log)
 # the firewall manager (HNetCfg.dll beside the program) and SQL Server (instance GB_MSSQL_EXPRESS,
 # its data in $RUN_DIR/sql-server).
-# The folder is kept between starts (the second start of S1 reads the Run value that the first one
+# The folder is kept between starts (the second start reads the Run value that the first one
 # wrote).
 #   --fresh              lay the folder out anew
 #   --no-gb              no Gb.exe above the program: the GB path comes from

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>S1: the start of the setup program, and the rules it rests on.</summary>
+''' <summary>The start of the setup program, and the rules it rests on.</summary>
 Public Class AvvioTests
 
     Private Const CHIAVE_RUN As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Run"

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Reflection
 
-''' <summary>S3: the downloads of the Installa button, from the setup server's stand-in.</summary>
+''' <summary>The downloads of the Installa button, from the setup server's stand-in.</summary>
 Public Class DownloadTests
 
     Private Shared ReadOnly FileServer As String() = {"setup/GB.exe.zip", "setup/app.zip", "setup/lib.zip", "Servizio/DatabaseBrowserPortable.paf.exe",

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>S5 and S6: the GB install after SQL Server, and the SSMS install's log.</summary>
+''' <summary>The GB install after SQL Server, and the SSMS install's log.</summary>
 Public Class GbESsmsTests
 
     <Fact>

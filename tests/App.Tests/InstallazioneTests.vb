@@ -1,6 +1,6 @@
 Imports Mono.Data.Sqlite
 
-''' <summary>S4 and the SQL Server stand-in: InstallWorker, as the Installa button runs it.</summary>
+''' <summary>The install steps and the SQL Server stand-in: InstallWorker, as the Installa button runs it.</summary>
 Public Class InstallazioneTests
 
     Private Shared Function AvviaSqlServer(ByVal ambiente As AmbienteInstallazione, ByVal password As String) As StandIn

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The resume (Riprendi), S7 and S8: DoInstall.LogSetupAggiornato reads the SqlInstall.log of an
+''' The resume (Riprendi), View Log and Re-run Step: DoInstall.LogSetupAggiornato reads the SqlInstall.log of an
 ''' earlier install; View Log shows the program's log.
 ''' </summary>
 Public Class LogSetupTests

@@ -1,4 +1,4 @@
-''' <summary>S2 and S9: the wizard window and its close.</summary>
+''' <summary>The wizard window and its close.</summary>
 Public Class WizardTests
 
     Private Function ApriWizard(ByVal pathDownloads As String) As frmSqlSetup
