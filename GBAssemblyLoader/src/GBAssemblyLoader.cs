@@ -24,16 +24,12 @@ namespace GBAssemblyLoader
 				}
 				else
 				{
-					Assembly thisAssembly = Assembly.GetExecutingAssembly();
-					AssemblyName [] referncedAssemblies = thisAssembly.GetReferencedAssemblies();
-
 					int commaIndex = args.Name.IndexOf(",");
 					string simpleName = commaIndex >= 0 ? args.Name.Substring(0, commaIndex) : args.Name;
 					assemblyPath = @"C:\gb\Lib\" + simpleName + ".dll";
 					if(assemblyPath != string.Empty)
 					{																		
-						Assembly myAssembly = Assembly.LoadFrom(assemblyPath);
-						return myAssembly;
+						return Assembly.LoadFrom(assemblyPath);
 					}
 				}
 			}
